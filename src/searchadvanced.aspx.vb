@@ -181,6 +181,7 @@ Partial Public Class Details
 
         Table1.Rows(Table1.Rows.Count - 1).Cells.Add(New TableCell)
         Table1.Rows(Table1.Rows.Count - 1).Cells(1).Controls.Add(New DropDownList)
+        CType(Table1.Rows(Table1.Rows.Count - 1).Cells(1).Controls(0), DropDownList).ID = "uxCondition" & currentRow
         Call BuildConditionList(CType(Table1.Rows(Table1.Rows.Count - 1).Cells(1).Controls(0), DropDownList), CType(Table1.Rows(Table1.Rows.Count - 1).Cells(0).Controls(0), DropDownList).Attributes("0"))
 
         Table1.Rows(Table1.Rows.Count - 1).Cells.Add(New TableCell)
