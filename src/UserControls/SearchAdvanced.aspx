@@ -1,4 +1,4 @@
-<%@ Page Language="VB" AutoEventWireup="false" CodeFile="SearchAdvanced.aspx.vb" EnableSessionState="True" Inherits="Details" Theme="bank_theme1" %>
+<%@ Page Language="VB" AutoEventWireup="false" CodeBehind="SearchAdvanced.aspx.vb" EnableSessionState="True" Inherits="Details" Theme="bank_theme1" %>
 
 <!DOCTYPE html PUBLIC "-//W3C//DTD XHTML 1.0 Transitional//EN" "http://www.w3.org/TR/xhtml1/DTD/xhtml1-transitional.dtd">
 

@@ -1,0 +1,1 @@
+<%@ Page Language="VB" EnableSessionState="True" %><%-- Test data: stands in for the page that opens the dialog and writes out what the dialog leaves in the session. --%><%= Session("globalSearchCriteria") %>|<%= Session("TotalItems") %>

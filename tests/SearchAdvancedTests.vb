@@ -1,0 +1,47 @@
+' One test for each job of the Advanced Search page, through the page that run.sh serves, then the paths that they rest on.
+Public Class SearchAdvancedTests
+    Implements IClassFixture(Of Site)
+
+    Private Const Fields As String = "Name>varchar|Balance>decimal|Opened>datetime"
+    Private Const NumericOperators As String = " Equals To | Not Equals To | > | >= | < | <= "
+
+    <Fact>
+    Public Sub OpenShowsOneConditionRowForTheFields()
+        Dim browser As New Browser()
+        Dim html = browser.Open(Fields)
+        Assert.Equal("Name|Balance|Opened", browser.Options("uxDataField1"))
+        Assert.Equal(" Equals To | Not Equals To | Like | Not like | Contains ", browser.Options("uxCondition1"))
+        Assert.Contains(">Add new condition...</a>", html)
+        Assert.DoesNotContain("uxDataField2", html)
+    End Sub
+
+    <Fact>
+    Public Sub AddNewConditionAddsARowJoinedByAndOr()
+        Dim browser As New Browser()
+        browser.Open(Fields)
+        Dim html = browser.Post("__EVENTTARGET", "uxNewCondition")
+        Assert.Contains("name=""uxDataField2""", html)
+        Assert.Equal("And|Or", browser.Options("uxCon2"))
+        Assert.True(html.IndexOf("name=""uxCon2""") < html.IndexOf("name=""uxDataField2"""), "the And/Or list stands on the first row")
+        Assert.Equal("|2", browser.Session())
+    End Sub
+
+    <Fact>
+    Public Sub ChangingARowsFieldGivesTheOperatorsOfItsType()
+        Dim browser As New Browser()
+        browser.Open(Fields)
+        browser.Post("__EVENTTARGET", "uxDataField1", "uxDataField1", "Balance")
+        Assert.Equal(NumericOperators, browser.Options("uxCondition1"))
+    End Sub
+
+    <Fact>
+    Public Sub NewSearchStartsAgainWithOneEmptyRow()
+        Dim browser As New Browser()
+        browser.Open(Fields)
+        browser.Post("uxfv1", "Smith", "__EVENTTARGET", "uxNewCondition")
+        Dim html = browser.Post("__EVENTTARGET", "uxNewSearch")
+        Assert.Contains("<input type=""text"" name=""uxfv1"" id=""uxfv1"" />", html)
+        Assert.DoesNotContain("uxDataField2", html)
+        Assert.Equal("|1", browser.Session())
+    End Sub
+End Class
