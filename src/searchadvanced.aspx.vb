@@ -45,7 +45,7 @@ Partial Public Class Details
         With conditionList
             .Items.Clear()
             Select Case Split(sAttributes, "|")(0).ToLower
-                Case "numeric", "int32", "datetime", "decimal"
+                Case "numeric", "number", "int", "int32", "datetime", "decimal"
                     .Items.Add(" Equals To ")
                     .Items(.Items.Count - 1).Value = " = "
                     .Items.Add(" Not Equals To ")

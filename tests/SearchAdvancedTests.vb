@@ -44,4 +44,22 @@ Public Class SearchAdvancedTests
         Assert.DoesNotContain("uxDataField2", html)
         Assert.Equal("|1", browser.Session())
     End Sub
+
+    <Fact>
+    Public Sub SearchKeepsTheOperatorChosenOnAnAddedRow()
+        Dim browser As New Browser()
+        browser.Open("Balance>decimal|Name>varchar")
+        browser.Post("uxCondition1", " > ", "uxfv1", "5", "__EVENTTARGET", "uxNewCondition")
+        browser.Post("uxCondition2", " <= ", "uxfv2", "100", "uxCon2", "Or", "uxSearch", "Search")
+        Assert.Equal(" a.[Balance]  >  5 Or  a.[Balance]  <=  100|", browser.Session())
+    End Sub
+
+    <Fact>
+    Public Sub IntFieldGetsTheNumericOperatorsAndSearchesForTheNumber()
+        Dim browser As New Browser()
+        browser.Open("Qty>int")
+        Assert.Equal(NumericOperators, browser.Options("uxCondition1"))
+        browser.Post("uxCondition1", " >= ", "uxfv1", "7", "uxSearch", "Search")
+        Assert.Equal(" a.[Qty]  >=  7|", browser.Session())
+    End Sub
 End Class
