@@ -112,7 +112,7 @@ Partial Public Class Details
             sb.Append(" a.[" + CType(Table1.Rows(icount).Cells(0).Controls(0), DropDownList).SelectedItem.ToString.Replace("]", "]]") + "] ")
             sb.Append(CType(Table1.Rows(icount).Cells(1).Controls(0), DropDownList).SelectedValue.ToString + " ")
             Select Case strValue.ToLower
-                Case "varchar", "string"
+                Case "varchar", "char", "string"
                     Select Case CType(Table1.Rows(icount).Cells(1).Controls(0), DropDownList).SelectedValue.ToString
                         Case " = ", " <> "
                             sb.Append("'" + SqlText(CType(Table1.Rows(icount).Cells(2).Controls(0), TextBox).Text) + "'")

@@ -62,4 +62,33 @@ Public Class SearchAdvancedTests
         browser.Post("uxCondition1", " >= ", "uxfv1", "7", "uxSearch", "Search")
         Assert.Equal(" a.[Qty]  >=  7|", browser.Session())
     End Sub
+
+    <Fact>
+    Public Sub SearchLeavesTheCriteriaAndClosesTheDialog()
+        Dim browser As New Browser()
+        browser.Open("Balance>decimal|Name>varchar")
+        browser.Post("uxCondition1", " >= ", "uxfv1", "100.5", "__EVENTTARGET", "uxNewCondition")
+        browser.Post("uxCon2", "Or", "uxDataField2", "Name", "__EVENTTARGET", "uxDataField2")
+        Dim html = browser.Post("uxCondition2", " Contains ", "uxfv2", "O'Brien", "uxSearch", "Search")
+        Assert.Contains("CloseFormOK();</script>", html)
+        Assert.Equal(" a.[Balance]  >=  100.5 Or  a.[Name]   Like '%O''Brien%'|", browser.Session())
+    End Sub
+
+    <Theory>
+    <InlineData("Code>char", "X", " a.[Code]  =  'X'")>
+    <InlineData("Balance>decimal", "a lot", " a.[Balance]  =  NULL")>
+    Public Sub SearchWritesTheValueAsItsFieldTypeNeeds(datafields As String, value As String, criteria As String)
+        Dim browser As New Browser()
+        browser.Open(datafields)
+        browser.Post("uxfv1", value, "uxSearch", "Search")
+        Assert.Equal(criteria & "|", browser.Session())
+    End Sub
+
+    <Fact>
+    Public Sub SearchWithNoValueNamesTheRowInTheValidationSummary()
+        Dim browser As New Browser()
+        browser.Open(Fields)
+        Dim html = browser.Post("uxSearch", "Search")
+        Assert.Matches("id=""ValidationSummary1""[^>]*>\s*Data is not entered for row No. 1<", html)
+    End Sub
 End Class

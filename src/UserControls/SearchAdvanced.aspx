@@ -6,6 +6,10 @@
 <head id="Head1" runat="server"><title>Advanced Search</title><meta http-equiv="pragma" content="no-cache">
 
     <link type="text/css" rel="stylesheet" href="../regbank.css" />
+    <script type="text/javascript">
+        // Search ends the dialog with OK: an opener that shows it modally reads returnValue.
+        function CloseFormOK() { window.returnValue = true; window.close(); }
+    </script>
  
 </head>
 <body>
