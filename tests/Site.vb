@@ -47,8 +47,8 @@ Public Class Browser
 
     Public Function Post(ParamArray changes() As String) As String
         Dim form As New Dictionary(Of String, String) From {{"__EVENTTARGET", ""}}
-        For Each input As Match In Regex.Matches(Html, "<input type=""(?:hidden|text)"" name=""([^""]+)""(?: id=""[^""]*"")?(?: value=""([^""]*)"")?")
-            form(input.Groups(1).Value) = WebUtility.HtmlDecode(input.Groups(2).Value)
+        For Each input As Match In Regex.Matches(Html, "<input type=""(?:hidden|text)""[^>]*>")
+            form(Regex.Match(input.Value, "name=""([^""]+)""").Groups(1).Value) = WebUtility.HtmlDecode(Regex.Match(input.Value, "value=""([^""]*)""").Groups(1).Value)
         Next
         For Each list As Match In Regex.Matches(Html, "<select name=""([^""]+)"".*?</select>", RegexOptions.Singleline)
             Dim chosen = Regex.Match(list.Value, "selected=""selected"" value=""([^""]*)""")
