@@ -102,16 +102,16 @@ Partial Public Class Details
     Protected Sub uxSearch_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles uxSearch.Click
         Dim strScript As String
         Dim sb As New StringBuilder()
-        Dim strValue As String
+        Dim strFieldType As String
 
         For icount As Integer = 0 To Table1.Rows.Count - 1
 
             ' Here, we take the hidden data which contains the data field type such as string, integer value.
-            strValue = CType(Table1.Rows(icount).Cells(0).Controls(0), DropDownList).Attributes(CType(Table1.Rows(icount).Cells(0).Controls(0), DropDownList).SelectedIndex)
+            strFieldType = CType(Table1.Rows(icount).Cells(0).Controls(0), DropDownList).Attributes(CType(Table1.Rows(icount).Cells(0).Controls(0), DropDownList).SelectedIndex)
             ' Based on the data choosen by the user we apped that many characters in our building criteria.
             sb.Append(" a.[" + CType(Table1.Rows(icount).Cells(0).Controls(0), DropDownList).SelectedItem.ToString.Replace("]", "]]") + "] ")
             sb.Append(CType(Table1.Rows(icount).Cells(1).Controls(0), DropDownList).SelectedValue.ToString + " ")
-            Select Case strValue.ToLower
+            Select Case strFieldType.ToLower
                 Case "varchar", "char", "string"
                     Select Case CType(Table1.Rows(icount).Cells(1).Controls(0), DropDownList).SelectedValue.ToString
                         Case " = ", " <> "
