@@ -169,15 +169,15 @@ Partial Public Class Details
         Table1.Rows.Add(New TableRow)
         Table1.Rows(Table1.Rows.Count - 1).Cells.Add(New TableCell)
 
-        Dim dropdownlist1 As New DropDownList
-        With dropdownlist1
+        Dim dataFieldList As New DropDownList
+        With dataFieldList
             .AutoPostBack = True
             .ID = "uxDataField" & currentRow
             .Attributes.Add("rowno", Table1.Rows.Count - 1)
             AddHandler .SelectedIndexChanged, AddressOf DataFieldchanged
         End With
-        Call LoadDatafields(dropdownlist1)
-        Table1.Rows(Table1.Rows.Count - 1).Cells(0).Controls.Add(dropdownlist1)
+        Call LoadDatafields(dataFieldList)
+        Table1.Rows(Table1.Rows.Count - 1).Cells(0).Controls.Add(dataFieldList)
 
         Table1.Rows(Table1.Rows.Count - 1).Cells.Add(New TableCell)
         Table1.Rows(Table1.Rows.Count - 1).Cells(1).Controls.Add(New DropDownList)
@@ -207,14 +207,14 @@ Partial Public Class Details
             Table1.Rows(Table1.Rows.Count - 1).Cells(3).Controls.Add(uxNewCondition)
         End If
 
-        Dim requiredfieldvalidator1 As New RequiredFieldValidator
-        With requiredfieldvalidator1
+        Dim valueValidator As New RequiredFieldValidator
+        With valueValidator
             .ID = "uxfv" & currentRow & "ReqExp"
             .ControlToValidate = CType(Table1.Rows(Table1.Rows.Count - 1).Cells(2).Controls(0), TextBox).UniqueID
             .ErrorMessage = "Data is not entered for row No. " & currentRow
             .Display = ValidatorDisplay.None
         End With
-        uxValidationPlaceHolder.Controls.Add(requiredfieldvalidator1)
+        uxValidationPlaceHolder.Controls.Add(valueValidator)
 
     End Sub
 
