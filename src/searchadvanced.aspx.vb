@@ -74,7 +74,7 @@ Partial Public Class Details
     End Sub
 
     Private Sub DataFieldchanged(ByVal sender As Object, ByVal e As System.EventArgs)
-        Dim intRowNo As Integer = CType(CType(sender, DropDownList).Attributes("rowno"), String)
+        Dim intRowNo As Integer = CType(sender, DropDownList).Attributes("rowno")
         Dim sAtribute As String = _
            CType(Table1.Rows(intRowNo).Cells(0).Controls(0), DropDownList).Attributes(CType(Table1.Rows(intRowNo).Cells(0).Controls(0), DropDownList).SelectedIndex)
 
@@ -110,10 +110,10 @@ Partial Public Class Details
             strFieldType = CType(Table1.Rows(icount).Cells(0).Controls(0), DropDownList).Attributes(CType(Table1.Rows(icount).Cells(0).Controls(0), DropDownList).SelectedIndex)
             ' Based on the data choosen by the user we apped that many characters in our building criteria.
             sb.Append(" a.[" + CType(Table1.Rows(icount).Cells(0).Controls(0), DropDownList).SelectedItem.ToString.Replace("]", "]]") + "] ")
-            sb.Append(CType(Table1.Rows(icount).Cells(1).Controls(0), DropDownList).SelectedValue.ToString + " ")
+            sb.Append(CType(Table1.Rows(icount).Cells(1).Controls(0), DropDownList).SelectedValue + " ")
             Select Case strFieldType.ToLower
                 Case "varchar", "char", "string"
-                    Select Case CType(Table1.Rows(icount).Cells(1).Controls(0), DropDownList).SelectedValue.ToString
+                    Select Case CType(Table1.Rows(icount).Cells(1).Controls(0), DropDownList).SelectedValue
                         Case " = ", " <> "
                             sb.Append("'" + SqlText(CType(Table1.Rows(icount).Cells(2).Controls(0), TextBox).Text) + "'")
                         Case " Like "
@@ -126,20 +126,20 @@ Partial Public Class Details
                             sb.Append("'%" + SqlText(CType(Table1.Rows(icount).Cells(2).Controls(0), TextBox).Text) + "%'")
                     End Select
                 Case "numeric", "number", "int", "decimal", "int32"
-                    Select Case CType(Table1.Rows(icount).Cells(1).Controls(0), DropDownList).SelectedValue.ToString
+                    Select Case CType(Table1.Rows(icount).Cells(1).Controls(0), DropDownList).SelectedValue
                         Case " = ", " <> "
-                            sb.Append(SqlNumber(CType(Table1.Rows(icount).Cells(2).Controls(0), TextBox).Text) + "")
+                            sb.Append(SqlNumber(CType(Table1.Rows(icount).Cells(2).Controls(0), TextBox).Text))
                         Case " > "
-                            sb.Append(SqlNumber(CType(Table1.Rows(icount).Cells(2).Controls(0), TextBox).Text) + "")
+                            sb.Append(SqlNumber(CType(Table1.Rows(icount).Cells(2).Controls(0), TextBox).Text))
                         Case " >= "
-                            sb.Append(SqlNumber(CType(Table1.Rows(icount).Cells(2).Controls(0), TextBox).Text) + "")
+                            sb.Append(SqlNumber(CType(Table1.Rows(icount).Cells(2).Controls(0), TextBox).Text))
                         Case " < "
-                            sb.Append(SqlNumber(CType(Table1.Rows(icount).Cells(2).Controls(0), TextBox).Text) + "")
+                            sb.Append(SqlNumber(CType(Table1.Rows(icount).Cells(2).Controls(0), TextBox).Text))
                         Case " <= "
-                            sb.Append(SqlNumber(CType(Table1.Rows(icount).Cells(2).Controls(0), TextBox).Text) + "")
+                            sb.Append(SqlNumber(CType(Table1.Rows(icount).Cells(2).Controls(0), TextBox).Text))
                     End Select
                 Case "datetime"
-                    Select Case CType(Table1.Rows(icount).Cells(1).Controls(0), DropDownList).SelectedValue.ToString
+                    Select Case CType(Table1.Rows(icount).Cells(1).Controls(0), DropDownList).SelectedValue
                         Case " = ", " <> "
                             sb.Append("'" + SqlText(CType(Table1.Rows(icount).Cells(2).Controls(0), TextBox).Text) + "' ")
                         Case " > "
